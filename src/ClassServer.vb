@@ -202,6 +202,20 @@ Partial Public Class ClassServer
             Return _isRunning
         End Get
     End Property
+    Public Sub New(ByVal f As Form1)
+        _p_form = f
+        disp_msgMarshaler = AddressOf f.disp_msg
+        disp_modeMarshaler = AddressOf f.disp_mode
+    End Sub
+    ''' <summary>
+    ''' Hands a log line to the form's thread, so lines from the service thread reach the log window.
+    ''' </summary>
+    Public Sub MyPrint(ByVal msg As String)
+        Try
+            _p_form.Invoke(Me.disp_msgMarshaler, New Object() {msg})
+        Catch ex As Exception
+        End Try
+    End Sub
     Public Sub _disp_mode(mode As Boolean)
         Dim uiArguments() As Object
         Try

@@ -146,6 +146,26 @@ Public Class Form1
         ' than the defaults.
         clsServer = New ClassServer(Me)
 
+        apply_config()
+
+        ' Autostart sets the same flag as the Start button.
+        If CBool(config_keys("common.autostart.bool")) Then
+            clsServer.isRunning = True
+        End If
+
+        If CBool(config_keys("common.minimum.bool")) Then
+            Me.WindowState = FormWindowState.Minimized
+        End If
+
+        ' NotifyIcon.Text throws if it is longer than 63 characters, so the name and version
+        ' together must stay within that.
+        NotifyIcon1.Text = ApplicationFullName & " " & ApplicationVersion
+    End Sub
+
+    ''' <summary>
+    ''' Hands config_keys to clsServer: at start, and again after the settings dialog's OK.
+    ''' </summary>
+    Friend Sub apply_config()
         clsServer.in_port = CInt(config_keys("client.port.int"))
         clsServer.in_ip = CStr(config_keys("client.ip.str"))
 
@@ -162,9 +182,8 @@ Public Class Form1
         clsServer.disp_debug = CBool(config_keys("log.disp_debug.bool"))
 
         Dim sum As Integer = CInt(config_keys("smtp.sum.int"))
+        Dim SmtpList As New List(Of SmtpStruct)
         If 0 < sum Then
-            Dim SmtpList As List(Of SmtpStruct) = clsServer.smtplist
-
             ' Profiles are appended in number order, so list position i-1 holds profile i.
             For i As Integer = 1 To sum
                 Dim data As New SmtpStruct
@@ -181,22 +200,8 @@ Public Class Form1
 
                 SmtpList.Add(data)
             Next
-
-            clsServer.smtplist = SmtpList
         End If
-
-        ' Autostart sets the same flag as the Start button.
-        If CBool(config_keys("common.autostart.bool")) Then
-            clsServer.isRunning = True
-        End If
-
-        If CBool(config_keys("common.minimum.bool")) Then
-            Me.WindowState = FormWindowState.Minimized
-        End If
-
-        ' NotifyIcon.Text throws if it is longer than 63 characters, so the name and version
-        ' together must stay within that.
-        NotifyIcon1.Text = ApplicationFullName & " " & ApplicationVersion
+        clsServer.smtplist = SmtpList
     End Sub
 
     Public Sub disp_msg(ByVal msg As String)

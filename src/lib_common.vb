@@ -1,24 +1,6 @@
 Imports System.Text
 Module lib_common
 
-    Public Declare Auto Function GetPrivateProfileString _
-      Lib "KERNEL32.DLL" (ByVal lpAppName As String, _
-     ByVal lpKeyName As String, _
-     ByVal lpDefault As String, _
-     ByVal lpReturnedString As StringBuilder, _
-     ByVal nSize As Integer, _
-     ByVal lpFileName As String) As Integer
-    Public Declare Function WritePrivateProfileString _
-       Lib "KERNEL32.DLL" (ByVal lpAppName As String, _
-      ByVal lpKeyName As String, _
-      ByVal lpString As String, _
-      ByVal lpFileName As String) As Integer
-    Public Declare Auto Function GetPrivateProfileInt _
-       Lib "KERNEL32.DLL" (ByVal lpAppName As String, _
-       ByVal lpKeyName As String, _
-       ByVal nDefault As Integer, _
-       ByVal lpFileName As String) As Integer
-
     ''' <summary>
     ''' Returns False and puts the exception text in message when the clipboard call throws; on
     ''' success message is left untouched. flag is passed to SetDataObject as its copy argument,

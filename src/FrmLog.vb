@@ -1,0 +1,21 @@
+Public Class FrmLog
+    Public p_form As Form1
+
+    Public Sub clear_log()
+        TextBox1.Clear()
+    End Sub
+
+    Public Sub AppendText(ByVal msg As String)
+        TextBox1.AppendText(msg)
+    End Sub
+
+    ''' <summary>
+    ''' Form1 keeps this one instance and shows it again, so the user's close only hides it.
+    ''' </summary>
+    Private Sub FrmLog_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        If e.CloseReason = CloseReason.UserClosing Then
+            e.Cancel = True
+            Me.Hide()
+        End If
+    End Sub
+End Class
