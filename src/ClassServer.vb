@@ -369,11 +369,11 @@ Partial Public Class ClassServer
                 MyPrint("* 起動に失敗しました" & vbCrLf & ex.Message & vbCrLf)
                 _isRunning = False
                 _disp_mode(_isRunning)
+
+                stop_service("起動に失敗したため待機スレッドを終了しました")
             End If
 
         End Try
-
-        stop_service("起動に失敗したため待機スレッドを終了しました")
 
     End Sub
 
