@@ -20,12 +20,9 @@ Public Class ForwardTests
                     "MAIL FROM:<d@x.org>", "RCPT TO:<e@y.org>", "DATA", "Subject: two", "", "second body", ".",
                     "QUIT")
                 Assert.Equal("221 Bye", replies.Last())
-                wait_log(f, "メール送信")
-                Assert.Contains("(o)メール送信を完了しました", log_text(f))
-
-                pump_until(Function() up.text.Contains("second body"))
+                Assert.True(sent(f))
                 Assert.Contains(ini("MAIL FROM:<a@x.org>", "RCPT TO:<b@y.org>", "RCPT TO:<c@z.org>", "DATA",
-                                    "Subject: one", "", "first body", ".dot line", "."), up.text)
+                                    "Subject: one", "", "first body", ".dot line", "."), up.received("second body"))
                 Assert.Contains(ini("MAIL FROM:<d@x.org>", "RCPT TO:<e@y.org>", "DATA",
                                     "Subject: two", "", "second body", "."), up.text)
             Finally
@@ -61,20 +58,16 @@ Public Class ForwardTests
                     "MAIL FROM:<p@x.org>", "RCPT TO:<r@y.org>", "DATA", "profile mail", ".", "QUIT")
                 Assert.Equal("501 Invalid From Address", replies(2))
                 Assert.Equal("250 Ok", replies(3))
-                wait_log(f, "メール送信")
-                Assert.Contains("(o)メール送信を完了しました", log_text(f))
-                pump_until(Function() profile.text.Contains("profile mail"))
-                Assert.Contains("MAIL FROM:<p@x.org>", profile.text)
+                Assert.True(sent(f))
+                Assert.Contains("MAIL FROM:<p@x.org>", profile.received("profile mail"))
 
                 ' With send_common_smtp an unknown sender goes through the common server.
                 f.clsServer.out_send_common_smtp = True
                 f.frm_log.clear_log()
                 replies = talk(port, "HELO c", "MAIL FROM:<other@x.org>", "RCPT TO:<r@y.org>", "DATA", "common mail", ".", "QUIT")
                 Assert.Equal("250 Ok", replies(2))
-                wait_log(f, "メール送信")
-                Assert.Contains("(o)メール送信を完了しました", log_text(f))
-                pump_until(Function() common.text.Contains("common mail"))
-                Assert.Contains("MAIL FROM:<other@x.org>", common.text)
+                Assert.True(sent(f))
+                Assert.Contains("MAIL FROM:<other@x.org>", common.received("common mail"))
                 Assert.DoesNotContain("common mail", profile.text)
             Finally
                 close_form(f)
@@ -89,7 +82,6 @@ Public Class ForwardTests
         Try
             Assert.Null(talk(port)(0))
             wait_log(f, "許可されていない接続です(127.0.0.1)")
-            Assert.Contains("許可されていない接続です(127.0.0.1)", log_text(f))
         Finally
             close_form(f)
         End Try
@@ -102,19 +94,19 @@ Public Class ForwardTests
             Dim f As Form1 = open_form(server_ini(port, "[server]", "smtpauth=1", "port=" & up.port, "host=", "user=u", "pass=wrong"))
             Try
                 talk(port, one_mail)
-                wait_log(f, "(x)メール送信")
+                Assert.False(sent(f))
                 Assert.Contains("共用SMTPサーバー名を指定してください", log_text(f))
 
                 f.frm_log.clear_log()
                 f.clsServer.out_server = "127.0.0.1"
                 talk(port, one_mail)
-                wait_log(f, "(x)メール送信")
+                Assert.False(sent(f))
                 Assert.Contains("535", log_text(f))
 
                 f.frm_log.clear_log()
                 f.clsServer.out_port = free_port()
                 talk(port, one_mail)
-                wait_log(f, "(x)メール送信")
+                Assert.False(sent(f))
                 Assert.Contains("に接続できませんでした", log_text(f))
                 Assert.DoesNotContain("body", up.text)
             Finally

@@ -60,7 +60,16 @@ Module TestSupport
 
     Sub wait_log(ByVal f As Form1, ByVal text As String)
         pump_until(Function() log_text(f).Contains(text))
+        Assert.Contains(text, log_text(f))
     End Sub
+
+    ''' <summary>
+    ''' Waits for the sending that follows QUIT; True when the log says it completed.
+    ''' </summary>
+    Function sent(ByVal f As Form1) As Boolean
+        wait_log(f, "メール送信")
+        Return log_text(f).Contains("(o)メール送信を完了しました")
+    End Function
 
     ''' <summary>
     ''' Closes pf4ts's message boxes, on whichever thread shows them; True when one was open.
@@ -131,6 +140,14 @@ Module TestSupport
             proc.BeginOutputReadLine()
             pump_until(Function() text.Contains("listening"))
         End Sub
+
+        ''' <summary>
+        ''' What it printed, once mark is among it.
+        ''' </summary>
+        Function received(ByVal mark As String) As String
+            pump_until(Function() text.Contains(mark))
+            Return text
+        End Function
 
         ReadOnly Property text As String
             Get
