@@ -13,7 +13,7 @@ Namespace Valritia.Mail
         End Enum
 
         ''' <summary>
-        ''' True: data_list holds the DATA lines as the client sent them, dot-stuffed and ending in ".".
+        ''' data_list holds the DATA lines as the client sent them, dot-stuffed and ending in ".".
         ''' </summary>
         Public Property SimpleSend As Boolean = False
         Public Property SmtpServer As String = ""
@@ -75,11 +75,10 @@ Namespace Valritia.Mail
                 Next
                 If Not command("DATA", "354") Then Return False
 
+                ' data_list is sent as it stands: the client's DATA lines, ending in ".".
                 For Each line As String In obj.data_list
-                    If Not SimpleSend AndAlso line.StartsWith(".") Then line = "." & line
                     _writer.WriteLine(line)
                 Next
-                If Not SimpleSend Then _writer.WriteLine(".")
 
                 Return expect("250")
             Catch ex As Exception
