@@ -278,7 +278,7 @@ Partial Public Class ClassServer
     End Function
     Private Function is_valid_remote(ip As String) As Boolean
         If _in_ip = "" Then
-            Return True
+            Return IPAddress.IsLoopback(IPAddress.Parse(ip))
         End If
 
         Dim tmp() As String = Split(_in_ip, ",")
@@ -717,7 +717,7 @@ Partial Public Class ClassServer
 
             End Try
 
-            If myBreak And received_sum > 0 Then
+            If received_sum > 0 Then
                 Dim reason As String, ret As Boolean
 
                 MyPrint("指定されたサーバにメールを送信開始します" & vbCrLf)
@@ -867,6 +867,7 @@ Partial Public Class ClassServer
                         'NG
                         MyPrint("(x)失敗" & vbCrLf)
                         reason = "(" & (idx + 1) & "/" & received_sum & ")番目のメッセージの送信に失敗しました(SMTPサーバ設定なし)" & vbCrLf & smtp.message & vbCrLf
+                        ret = False
                         Exit For
                     End If
                 End If
@@ -908,6 +909,7 @@ Partial Public Class ClassServer
                     "(" & smtp.SmtpPort & "番ポートがネットワークにより遮断されている可能性があります)"
                 reason = reason & vbCrLf & smtp.message & vbCrLf
 
+                ret = False
                 Exit For
             End If
         Next

@@ -1,3 +1,7 @@
+Imports System.Net
+Imports System.Net.NetworkInformation
+Imports System.Net.Sockets
+
 Public Class ForwardTests
 
     Private Shared ReadOnly one_mail() As String = {"HELO c", "MAIL FROM:<a@x.org>", "RCPT TO:<b@y.org>", "DATA", "body", ".", "QUIT"}
@@ -82,9 +86,41 @@ Public Class ForwardTests
         Try
             Assert.Null(talk(port)(0))
             wait_log(f, "許可されていない接続です(127.0.0.1)")
+
+            ' An empty list lets in this machine's loopback alone, not a host on the network.
+            f.clsServer.in_ip = ""
+            Assert.StartsWith("220 ", talk(port)(0))
+            Dim outer As String = NetworkInterface.GetAllNetworkInterfaces().
+                SelectMany(Function(n) n.GetIPProperties().UnicastAddresses).Select(Function(u) u.Address).
+                First(Function(a) a.AddressFamily = AddressFamily.InterNetwork AndAlso Not IPAddress.IsLoopback(a)).ToString()
+            Assert.Null(talk_to(outer, port)(0))
+            wait_log(f, "許可されていない接続です(" & outer & ")")
         Finally
             close_form(f)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub Mails_go_out_when_the_client_leaves_without_QUIT_and_a_later_unsent_mail_fails_the_sending()
+        Using up As New Upstream()
+            Dim port As Integer = free_port()
+            Dim f As Form1 = open_form(server_ini(port, "[server]", "smtpauth=0", "select_smtp=2",
+                "[smtp]", "sum=2", "use_flag1=1", "smtpauth1=0", "port1=" & up.port, "server1=127.0.0.1", "from_email1=a@x.org",
+                "use_flag2=1", "smtpauth2=0", "port2=" & free_port(), "server2=127.0.0.1", "from_email2=d@x.org"))
+            Try
+                talk(port, one_mail.Take(6).ToArray())
+                Assert.True(sent(f))
+                Assert.Contains("body", up.received("body"))
+
+                f.frm_log.clear_log()
+                talk(port, "HELO c", "MAIL FROM:<a@x.org>", "RCPT TO:<b@y.org>", "DATA", "first", ".",
+                    "MAIL FROM:<d@x.org>", "RCPT TO:<e@y.org>", "DATA", "second", ".", "QUIT")
+                Assert.False(sent(f))
+                Assert.Contains("(2/2)番目のメッセージ送信においてSMTPサーバ(127.0.0.1)に接続できませんでした", log_text(f))
+            Finally
+                close_form(f)
+            End Try
+        End Using
     End Sub
 
     <Fact>

@@ -64,7 +64,7 @@ Module TestSupport
     End Sub
 
     ''' <summary>
-    ''' Waits for the sending that follows QUIT; True when the log says it completed.
+    ''' Waits for the sending that ends a session; True when the log says it completed.
     ''' </summary>
     Function sent(ByVal f As Form1) As Boolean
         wait_log(f, "メール送信")
@@ -90,10 +90,14 @@ Module TestSupport
     ''' replies, the greeting first; the lines after a 354 up to "." get none.
     ''' </summary>
     Function talk(ByVal port As Integer, ByVal ParamArray lines() As String) As List(Of String)
+        Return talk_to("127.0.0.1", port, lines)
+    End Function
+
+    Function talk_to(ByVal host As String, ByVal port As Integer, ByVal ParamArray lines() As String) As List(Of String)
         Dim t As Task(Of List(Of String)) = Task.Run(
             Function()
                 Dim replies As New List(Of String)
-                Using client As New TcpClient("127.0.0.1", port)
+                Using client As New TcpClient(host, port)
                     client.ReceiveTimeout = 30000
                     Dim reader As New StreamReader(client.GetStream(), Encoding.ASCII)
                     Dim writer As New StreamWriter(client.GetStream(), Encoding.ASCII) With {.NewLine = vbCrLf, .AutoFlush = True}
