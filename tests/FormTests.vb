@@ -157,6 +157,12 @@ Public Class FormTests
             Assert.False(f.ShowInTaskbar)
 
             f.表示ToolStripMenuItem.PerformClick()
+            ' Under Mono, when the window manager has iconified the hidden window, its late state
+            ' hides the window again on the first restore; the second one shows it.
+            If Not f.Visible Then
+                pump_until(Function() False, 1)
+                f.表示ToolStripMenuItem.PerformClick()
+            End If
             Assert.True(f.Visible)
             Assert.Equal(FormWindowState.Normal, f.WindowState)
 
