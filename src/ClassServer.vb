@@ -25,10 +25,10 @@ Partial Public Class ClassServer
 
     Private Shared _isRunning As Boolean = False
     Private Shared _p_form As Form1 = Nothing
-    Private Shared _in_port As Integer = 25
+    Private Shared _in_port As Integer = Module1.APPLICATION_DEFAULT_SMTP_PORT
     Private Shared _in_ip As String = ""
     Private Shared _out_smtpauth As Boolean = True
-    Private Shared _out_port As Integer = 587
+    Private Shared _out_port As Integer = Module1.APPLICATION_DEFAULT_SUBMISSION_PORT
     Private Shared _out_server As String = ""
     Private Shared _out_user As String = ""
     Private Shared _out_pass As String = ""
@@ -828,8 +828,8 @@ Partial Public Class ClassServer
         smtp.SimpleSend = True
         smtp.SmtpPort = port
         smtp.SmtpServer = server
-        smtp.sendtimeout = 10000
-        smtp.readtimeout = 10000
+        smtp.sendtimeout = Module1.APPLICATION_DEFAULT_TIMEOUT
+        smtp.readtimeout = Module1.APPLICATION_DEFAULT_TIMEOUT
         smtp.AuthUserName = user
         smtp.AuthPassword = pass
 

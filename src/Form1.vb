@@ -126,10 +126,10 @@ Public Class Form1
         ' is missing, load_profile returns and these values stay.
         config_keys("common.autostart.bool") = False
         config_keys("common.minimum.bool") = False
-        config_keys("client.port.int") = 25
+        config_keys("client.port.int") = APPLICATION_DEFAULT_SMTP_PORT
         config_keys("client.ip.str") = ""
         config_keys("server.smtpauth.bool") = True
-        config_keys("server.port.int") = 587
+        config_keys("server.port.int") = APPLICATION_DEFAULT_SUBMISSION_PORT
         config_keys("server.host.str") = ""
         config_keys("server.user.str") = ""
         config_keys("server.pass.str") = ""
