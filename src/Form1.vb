@@ -219,7 +219,7 @@ Public Class Form1
         Me.frm_version.Label3.Text = "Version" & ApplicationVersion
     End Sub
 
-    Private Sub ファイルFToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ファイルFToolStripMenuItem.Click, _
+    Private Sub 終了XToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 終了XToolStripMenuItem.Click, _
         終了ToolStripMenuItem.Click
 
         Me.force_exit = True
