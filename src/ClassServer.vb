@@ -771,19 +771,19 @@ Partial Public Class ClassServer
         Dim common_server As String = server
         Dim common_user As String = user
         Dim common_pass As String = pass
-        Dim step1OK As Boolean
+        Dim use_common_smtp As Boolean
 
         reason = ""
 
-        step1OK = False
+        use_common_smtp = False
         If _out_select_smtp = 2 Then
             If _out_send_common_smtp Then
-                step1OK = True
+                use_common_smtp = True
             End If
         Else
-            step1OK = True
+            use_common_smtp = True
         End If
-        If step1OK Then
+        If use_common_smtp Then
             If server = "" Then
                 reason = "共用SMTPサーバー名を指定してください" & vbCrLf
                 Return False

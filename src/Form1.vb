@@ -63,12 +63,12 @@ Public Class Form1
         ' profiles are read.
         Dim smtp_sum As Integer = CInt(config_keys("smtp.sum.int"))
         If 0 < smtp_sum Then
-            Dim smtp_count As Integer = 8
+            Dim keys_per_profile As Integer = 8
 
             ' Eight keys per profile, numbered from 1. For example, smtp.sum.int = 3 gives 24
             ' keys, indices 0 to 23. The eight assignments below must stay in step with
-            ' smtp_count.
-            Dim smtp_keys((smtp_sum * smtp_count) - 1) As String
+            ' keys_per_profile.
+            Dim smtp_keys((smtp_sum * keys_per_profile) - 1) As String
 
             Dim s As Integer = 0
             For i As Integer = 1 To smtp_sum
