@@ -217,10 +217,8 @@ Partial Public Class ClassServer
         End Try
     End Sub
     Public Sub _disp_mode(mode As Boolean)
-        Dim uiArguments() As Object
         Try
-            uiArguments = New Object() {mode}
-            _p_form.Invoke(Me.disp_modeMarshaler, uiArguments)
+            _p_form.Invoke(Me.disp_modeMarshaler, New Object() {mode})
         Catch ex As Exception
         End Try
     End Sub

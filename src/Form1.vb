@@ -82,7 +82,6 @@ Public Class Form1
                 smtp_keys(s) = "smtp.comment" & i & ".str" : s += 1
             Next
 
-            Dim SmtpList As New Hashtable
             If read_ini_file(file_path, smtp_keys, config_keys) = False Then
                 Return
             End If
@@ -188,14 +187,14 @@ Public Class Form1
             For i As Integer = 1 To sum
                 Dim data As New SmtpStruct
 
-                data.use_flag = CBool(config_keys("smtp.use_flag" & CStr(i) & ".bool"))
-                data.smtpauth = CBool(config_keys("smtp.smtpauth" & CStr(i) & ".bool"))
-                data.port = CInt(config_keys("smtp.port" & CStr(i) & ".int"))
-                data.server = CStr(config_keys("smtp.server" & CStr(i) & ".str"))
-                data.user = CStr(config_keys("smtp.user" & CStr(i) & ".str"))
-                data.pass = CStr(config_keys("smtp.pass" & CStr(i) & ".str"))
-                data.from_email = CStr(config_keys("smtp.from_email" & CStr(i) & ".str"))
-                data.comment = CStr(config_keys("smtp.comment" & CStr(i) & ".str"))
+                data.use_flag = CBool(config_keys("smtp.use_flag" & i & ".bool"))
+                data.smtpauth = CBool(config_keys("smtp.smtpauth" & i & ".bool"))
+                data.port = CInt(config_keys("smtp.port" & i & ".int"))
+                data.server = CStr(config_keys("smtp.server" & i & ".str"))
+                data.user = CStr(config_keys("smtp.user" & i & ".str"))
+                data.pass = CStr(config_keys("smtp.pass" & i & ".str"))
+                data.from_email = CStr(config_keys("smtp.from_email" & i & ".str"))
+                data.comment = CStr(config_keys("smtp.comment" & i & ".str"))
                 data.load_flag = False
 
                 SmtpList.Add(data)

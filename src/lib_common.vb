@@ -31,9 +31,7 @@ Module lib_common
     ''' </summary>
     Public Function write_ini_file(ByVal fname As String, ByVal ht As Hashtable) As Boolean
         Dim ret As Boolean = 0
-        Dim res As Integer
         Dim key As String
-        Dim token As String
         Dim sect As String
         Dim val As String
         Dim typ As String
@@ -45,8 +43,7 @@ Module lib_common
         End If
         If ht.Count > 0 Then
             For Each key In ht.Keys
-                token = "."
-                tok = Split(key, token)
+                tok = Split(key, ".")
                 If tok.Length >= 3 Then
                     ret = 1
                     sect = tok(0)
@@ -64,7 +61,7 @@ Module lib_common
                         Else
                             vl = ht(key)
                         End If
-                        res = WritePrivateProfileString(sect, val, vl, fname)
+                        WritePrivateProfileString(sect, val, vl, fname)
                     Catch e As Exception
                     End Try
                 End If
@@ -111,11 +108,10 @@ Module lib_common
     ''' or bool adds nothing to ht.
     ''' </summary>
     Public Function read_ini_file(ByVal fname As String, ByVal key() As String, ByRef ht As Hashtable) As Boolean
-        Dim i As Integer, j As Integer
-        Dim val, sect, str, tok, typ As String, tkey() As String
+        Dim i As Integer
+        Dim val, sect, str, typ As String, tkey() As String
         Dim res
 
-        Dim tini As Integer
         Dim theString As StringBuilder
 
         If key Is Nothing Then
@@ -130,7 +126,6 @@ Module lib_common
         If Not System.IO.File.Exists(fname) Then
             Return 0
         End If
-        tini = 0
 
         theString = New StringBuilder
         ' GetPrivateProfileString truncates values longer than this 64K-character buffer.
@@ -141,8 +136,7 @@ Module lib_common
 
 
             str = key(i)
-            tok = "."
-            tkey = Split(str, tok)
+            tkey = Split(str, ".")
             If tkey.Length >= 3 Then
                 sect = tkey(0)
                 val = tkey(1)
@@ -162,7 +156,7 @@ Module lib_common
                     If ht.Contains(str) Then
                         def = ht(str)
                     End If
-                    j = GetPrivateProfileString(sect, val, def, theString, theString.Capacity, fname)
+                    GetPrivateProfileString(sect, val, def, theString, theString.Capacity, fname)
                     res = theString.ToString
                 ElseIf typ = "bool" Then
                     Dim def As Integer = 0
