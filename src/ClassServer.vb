@@ -20,8 +20,8 @@ Partial Public Class ClassServer
     Delegate Sub disp_msgDelegate(ByVal msg As String)
     Private disp_msgMarshaler As disp_msgDelegate
 
-    Public Delegate Sub disp_mode(mode As Boolean)
-    Private disp_modeMarshaler As disp_mode
+    Public Delegate Sub disp_modeDelegate(mode As Boolean)
+    Private disp_modeMarshaler As disp_modeDelegate
 
     Private Shared _isRunning As Boolean = False
     Private Shared _p_form As Form1 = Nothing
